@@ -19,7 +19,7 @@ Partial Public Class AirCombat_IV
 
 #Region "Keypress event"
 
-    Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles Me.KeyUp
+    Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyUp
 
         If bSetupHelpMode Then
             '/* Handle key pressses for the ship engines configuration */

@@ -253,6 +253,195 @@ Partial Public Class AirCombat_IV
     End Sub
 
     ''' <summary>
+    ''' Reads every jet file in .\Scripts\JetFiles\Jets\ into TCustomJetCFGList, one entry a file,
+    ''' in the order of their names.
+    ''' The rocket_N, cannon_N and engine_N sections are the ones saveNewSetup writes; N counts up
+    ''' from 1 while the section has an enabled key. A missing key keeps the class default, and -1
+    ''' for a part id.
+    ''' </summary>
+    Private Sub loadJetConfig()
+        Dim n As Short
+        Dim sec As String
+        For Each sFile As String In Directory.GetFiles(".\Scripts\JetFiles\Jets\", "*.ini").OrderBy(Function(f) f)
+            iniFile = sFile
+            tmpTCustomJetCFG = New TCustomJetCFG
+            With tmpTCustomJetCFG
+                .fileName = Path.GetFileName(sFile)
+                .display_name = ReadINI("display_name", "general", .fileName)
+                .console_cmd_spawn = ReadINI("console_cmd_spawn", "general", "")
+                .jetModel = ReadINI("jetModel", "general", "")
+                .pilot_model = ReadINI("pilot_model", "general", "")
+                .sEnemy_model = ReadINI("enemy_model", "general", "")
+                .enemy_model = .sEnemy_model
+                .maxJetSpeed = CDbl(ReadINI("maxJetSpeed", "general", "0"))
+                .use_fake_jet = (ReadINI("use_fake_jet", "general", "0") = "1")
+                .engineMinFxSize = CDbl(ReadINI("engineMinFxSize", "general", "0"))
+                .engineIdleFxSize = CDbl(ReadINI("engineIdleFxSize", "general", "0"))
+                .engineMaxFxSize = CDbl(ReadINI("engineMaxFxSize", "general", "0"))
+                .skin_count = CShort(ReadINI("skin_count", "general", "0"))
+                .skin = CShort(ReadINI("skin", "general", "0"))
+                If ReadINI("preview", "general", "") <> "" Then
+                    .texPreview = New Texture(File.ReadAllBytes(".\Scripts\JetFiles\Jets\" & ReadINI("preview", "general", "")))
+                End If
+
+                .cam1_ahead_Offset = CDbl(ReadINI("cam1_ahead_Offset", "cameras", "0"))
+                .cam1_up_offset = CDbl(ReadINI("cam1_up_offset", "cameras", "0"))
+                .cam2_ahead_Offset = CDbl(ReadINI("cam2_ahead_Offset", "cameras", "0"))
+                .cam2_up_offset = CDbl(ReadINI("cam2_up_offset", "cameras", "0"))
+                .cam3_ahead_Offset = CDbl(ReadINI("cam3_ahead_Offset", "cameras", "0"))
+                .cam3_up_offset = CDbl(ReadINI("cam3_up_offset", "cameras", "0"))
+
+                .soundCannon = ReadINI("soundCannon", "sounds", "")
+                .soundJetIdle = ReadINI("soundJetIdle", "sounds", "")
+                .soundJetAccel = ReadINI("soundJetAccel", "sounds", "")
+                .soundJetAccel2 = ReadINI("soundJetAccel2", "sounds", "")
+                .soundBombRelease = ReadINI("soundBombRelease", "sounds", "")
+                .soundRocketMove = ReadINI("soundRocketMove", "sounds", "")
+
+                ' Part ids are the door ids that the flaps helper shows.
+                .cockpit_id = CShort(ReadINI("cockpit_id", "wings_flaps", "-1"))
+                .left_wing_id = CShort(ReadINI("left_wing_id", "wings_flaps", "-1"))
+                .right_wing_id = CShort(ReadINI("right_wing_id", "wings_flaps", "-1"))
+                .wingsAngle = CDbl(ReadINI("wingsAngle", "wings_flaps", .wingsAngle.ToString))
+                .maxWingAngle = CDbl(ReadINI("maxWingAngle", "wings_flaps", .maxWingAngle.ToString))
+                .left_flap_id = CShort(ReadINI("left_flap_id", "wings_flaps", "-1"))
+                .right_flap_id = CShort(ReadINI("right_flap_id", "wings_flaps", "-1"))
+                .idleFlapsAngle = CDbl(ReadINI("idleFlapsAngle", "wings_flaps", "0"))
+                .minFlapsAngle = CDbl(ReadINI("minFlapsAngle", "wings_flaps", "0"))
+                .maxFlapsAngle = CDbl(ReadINI("maxFlapsAngle", "wings_flaps", "0"))
+                .rudder_1_id = CShort(ReadINI("rudder_1_id", "wings_flaps", "-1"))
+                .rudder_2_id = CShort(ReadINI("rudder_2_id", "wings_flaps", "-1"))
+                .rudder_idle_angle = CDbl(ReadINI("rudder_idle_angle", "wings_flaps", "0"))
+                .rudder_min_angle = CDbl(ReadINI("rudder_min_angle", "wings_flaps", "0"))
+                .rudder_max_angle = CDbl(ReadINI("rudder_max_angle", "wings_flaps", "0"))
+                .elevator_1_id = CShort(ReadINI("elevator_1_id", "wings_flaps", "-1"))
+                .elevator_2_id = CShort(ReadINI("elevator_2_id", "wings_flaps", "-1"))
+                .elevator_idle_angle = CDbl(ReadINI("elevator_idle_angle", "wings_flaps", "0"))
+                .elevator_min_angle = CDbl(ReadINI("elevator_min_angle", "wings_flaps", "0"))
+                .elevator_max_angle = CDbl(ReadINI("elevator_max_angle", "wings_flaps", "0"))
+                .back_gears_r_id = CShort(ReadINI("back_gears_r_id", "wings_flaps", "-1"))
+                .back_gears_l_id = CShort(ReadINI("back_gears_l_id", "wings_flaps", "-1"))
+                .front_gears_r_id = CShort(ReadINI("front_gears_r_id", "wings_flaps", "-1"))
+                .front_gears_l_id = CShort(ReadINI("front_gears_l_id", "wings_flaps", "-1"))
+                .gears_closed_angle = CDbl(ReadINI("gears_closed_angle", "wings_flaps", "0"))
+                .gears_open_angle = CDbl(ReadINI("gears_open_angle", "wings_flaps", "0"))
+
+                .moveLeftForce = CDbl(ReadINI("moveLeftForce", "controls", "0"))
+                .moveRightForce = CDbl(ReadINI("moveRightForce", "controls", "0"))
+                .rollLeftForce = CDbl(ReadINI("rollLeftForce", "controls", "0"))
+                .rollRightForce = CDbl(ReadINI("rollRightForce", "controls", "0"))
+                .moveUpForce = CDbl(ReadINI("moveUpForce", "controls", "0"))
+                .moveDownForce = CDbl(ReadINI("moveDownForce", "controls", "0"))
+
+                n = 1
+                While ReadINI("extraID", "extra_" & n.ToString, "") <> ""
+                    sec = "extra_" & n.ToString
+                    tmpExtra = New jetExtras
+                    tmpExtra.extraID = CShort(ReadINI("extraID", sec, "-1"))
+                    tmpExtra.initiallyEnabled = (ReadINI("initiallyEnabled", sec, "0") = "1")
+                    tmpExtra.activateWhenFireCannon = (ReadINI("activateWhenFireCannon", sec, "0") = "1")
+                    tmpExtra.activateWhenFireRocket = (ReadINI("activateWhenFireRocket", sec, "0") = "1")
+                    tmpExtra.activateWhenFireBomb = (ReadINI("activateWhenFireBomb", sec, "0") = "1")
+                    tmpExtra.activateWhenReleaseFlares = (ReadINI("activateWhenReleaseFlares", sec, "0") = "1")
+                    tmpExtra.hotkey = [Enum].Parse(GetType(Keys), ReadINI("hotkey", sec, "None"), True)
+                    tmpExtra.autoOffTime = CDbl(ReadINI("autoOffTime", sec, "0"))
+                    .extraList.Add(tmpExtra)
+                    n += 1
+                End While
+
+                n = 1
+                While ReadINI("enabled", "rocket_" & n.ToString, "") <> ""
+                    sec = "rocket_" & n.ToString
+                    tmpRocket = New MR
+                    tmpRocket.enabled = (ReadINI("enabled", sec, "0") = "1")
+                    tmpRocket.isBomb = (ReadINI("is_bomb", sec, "0") = "1")
+                    tmpRocket.xAttach = CDbl(ReadINI("x", sec, "0"))
+                    tmpRocket.yAttach = CDbl(ReadINI("y", sec, "0"))
+                    tmpRocket.zAttach = CDbl(ReadINI("z", sec, "0"))
+                    tmpRocket.model_name = ReadINI("model_name", sec, tmpRocket.model_name)
+                    tmpRocket.visible_fired = (ReadINI("visible_fired", sec, "1") = "1")
+                    tmpRocket.visible_idle = (ReadINI("visible_idle", sec, "1") = "1")
+                    tmpRocket.speed_multiplier = CDbl(ReadINI("speed_multiplier", sec, tmpRocket.speed_multiplier.ToString))
+                    tmpRocket.explosion_size = CDbl(ReadINI("explosion_size", sec, tmpRocket.explosion_size.ToString))
+                    tmpRocket.explosion_force = CDbl(ReadINI("explosion_force", sec, tmpRocket.explosion_force.ToString))
+                    tmpRocket.propulsor_effect_size = CDbl(ReadINI("propulsor_effect_size", sec, tmpRocket.propulsor_effect_size.ToString))
+                    tmpRocket.damage_against_jets = CDbl(ReadINI("damage_against_jets", sec, "0"))
+                    .MRL.Add(tmpRocket)
+                    n += 1
+                End While
+
+                n = 1
+                While ReadINI("enabled", "cannon_" & n.ToString, "") <> ""
+                    sec = "cannon_" & n.ToString
+                    tmpCannon = New cannon
+                    tmpCannon.enabled = (ReadINI("enabled", sec, "0") = "1")
+                    tmpCannon.offPosition.X = CDbl(ReadINI("x", sec, "0"))
+                    tmpCannon.offPosition.Y = CDbl(ReadINI("y", sec, "0"))
+                    tmpCannon.offPosition.Z = CDbl(ReadINI("z", sec, "0"))
+                    tmpCannon.size = CDbl(ReadINI("size", sec, tmpCannon.size.ToString))
+                    tmpCannon.trace_size = CDbl(ReadINI("trace_size", sec, tmpCannon.trace_size.ToString))
+                    tmpCannon.damage = CInt(ReadINI("damage", sec, tmpCannon.damage.ToString))
+                    tmpCannon.range = CDbl(ReadINI("range", sec, tmpCannon.range.ToString))
+                    tmpCannon.shootTime = CShort(ReadINI("shootTime", sec, tmpCannon.shootTime.ToString))
+                    .cannList.Add(tmpCannon)
+                    n += 1
+                End While
+                ' One shootTime value is one group of cannons that fire together.
+                .cannonCount = CShort(.cannList.Select(Function(c) c.shootTime).Distinct().Count())
+
+                n = 1
+                While ReadINI("enabled", "engine_" & n.ToString, "") <> ""
+                    sec = "engine_" & n.ToString
+                    tmpEngine = New engine
+                    tmpEngine.enabled = (ReadINI("enabled", sec, "0") = "1")
+                    tmpEngine.offPosition.X = CDbl(ReadINI("x", sec, "0"))
+                    tmpEngine.offPosition.Y = CDbl(ReadINI("y", sec, "0"))
+                    tmpEngine.offPosition.Z = CDbl(ReadINI("z", sec, "0"))
+                    .engineList.Add(tmpEngine)
+                    n += 1
+                End While
+            End With
+            TCustomJetCFGList.Add(tmpTCustomJetCFG)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Reads the jet pickup points from .\Scripts\JetFiles\JetAquirementPos.ini, a section a point
+    ''' (point_1, point_2, ...) while the section names a jetModel. Missing keys keep TJetAP's own
+    ''' defaults. A point shown on the map gets its blip at checkPos.
+    ''' </summary>
+    Private Sub loadJetAquirementPos()
+        Dim n As Short = 1
+        Dim sec As String
+        iniFile = ".\Scripts\JetFiles\JetAquirementPos.ini"
+        While ReadINI("jetModel", "point_" & n.ToString, "") <> ""
+            sec = "point_" & n.ToString
+            tmpTJetAP = New TJetAP
+            With tmpTJetAP
+                .checkPos = New Vector3(CSng(ReadINI("checkPos_x", sec, "0")), CSng(ReadINI("checkPos_y", sec, "0")), CSng(ReadINI("checkPos_z", sec, "0")))
+                .jetPos = New Vector3(CSng(ReadINI("jetPos_x", sec, "0")), CSng(ReadINI("jetPos_y", sec, "0")), CSng(ReadINI("jetPos_z", sec, "0")))
+                .heading = CDbl(ReadINI("heading", sec, .heading.ToString))
+                .diameter = CDbl(ReadINI("diameter", sec, .diameter.ToString))
+                .cpAlpha = CShort(ReadINI("cpAlpha", sec, .cpAlpha.ToString))
+                .cpRcolor = CShort(ReadINI("cpRcolor", sec, .cpRcolor.ToString))
+                .cpGcolor = CShort(ReadINI("cpGcolor", sec, .cpGcolor.ToString))
+                .cpBcolor = CShort(ReadINI("cpBcolor", sec, .cpBcolor.ToString))
+                .checkPVisible = (ReadINI("checkPVisible", sec, If(.checkPVisible, "1", "0")) = "1")
+                .autoCreateJet = (ReadINI("autoCreateJet", sec, If(.autoCreateJet, "1", "0")) = "1")
+                .showOnMap = (ReadINI("showOnMap", sec, If(.showOnMap, "1", "0")) = "1")
+                .jetModel = ReadINI("jetModel", sec, "")
+                .skin = CShort(ReadINI("skin", sec, .skin.ToString))
+                .display_name = ReadINI("display_name", sec, .display_name)
+                If .showOnMap Then
+                    .tblip = Blip.AddBlip(.checkPos)
+                End If
+            End With
+            TJetAPList.Add(tmpTJetAP)
+            n += 1
+        End While
+    End Sub
+
+    ''' <summary>
     ''' A new generator is seeded from the current millisecond on each call, so two calls in the
     ''' same millisecond return the same number. The max bound is exclusive, and min greater than
     ''' max throws ArgumentOutOfRangeException. The result is returned boxed as Object.
@@ -424,15 +613,12 @@ Partial Public Class AirCombat_IV
     Partial Private Class TJet
 
         ''' <summary>
-        ''' Per-jet combat state. rockets and engines are declared without New, so they stay Nothing
-        ''' until assigned elsewhere.
+        ''' Per-jet combat state: the jet, its pilot and its gear and flap part ids. The rest, rockets
+        ''' and engines among it, is declared and created in the other part of TJet.
         ''' </summary>
         Public jet As Vehicle
         Public p As Ped
-        Public PTFXFire As Integer, PTFXSmoke As Integer, PTFXExp As Integer, timeRemove As Short, jetblip As Blip, timeWaitLaunch As Double, timeMissileAlarm As Double, timeMissileAlarmValue As Double, timeMissileLock As Double, timeMissileLockValue As Double, is_hunter As Boolean, is_fugitive As Boolean, isMP As Boolean, bAutoSpawn As Boolean, engines As List(Of engine), bExplodeJet As Boolean, lockedOnTarget As Boolean, timeOutFlare As Double, flareReleased As Boolean,
-     timeResetRot As Double, resetRot As Vector3, resetHeading As Double, resetSpeed As Double, actualSpeed As Double,
-     checkPAux As Checkpoint, DamagedByPlayer As Boolean,
-   back_gear_l As Short, back_gear_r As Short, front_gear_l As Short, front_gear_r As Short, flaps_r As Short, flaps_l As Short, flap_idle_angle As Double, gears_closed_angle As Double
+        Public back_gear_l As Short, back_gear_r As Short, front_gear_l As Short, front_gear_r As Short, flaps_r As Short, flaps_l As Short, flap_idle_angle As Double, gears_closed_angle As Double
 
     End Class
 
