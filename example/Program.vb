@@ -93,6 +93,7 @@ Module Program
         If Not e.Visible Then s &= " hidden"
         If e.FreezePosition Then s &= " frozen"
         If Script.Exists(e.Blip) Then s &= " blip " & CInt(e.Blip.Color)
+        If e.AttachedTo IsNot Nothing Then s &= " attached to " & e.AttachedTo.ToString()
         Return s
     End Function
 

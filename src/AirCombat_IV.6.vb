@@ -281,13 +281,14 @@ Partial Public Class AirCombat_IV
                     For Each jj As TJet In jetList
                         If jj.jet = v Then
                             jet = jj
-                            Return
+                            Exit For
                         End If
                     Next
                     myP = v.GetPedOnSeat(VehicleSeat.Driver)
-                    If Exists(jet) AndAlso Exists(myP) AndAlso Not myP.Metadata.IsJetPilot Then
+                    If Not Exists(jet) AndAlso Exists(myP) AndAlso Not myP.Metadata.IsJetPilot Then
                         If Not Exists(jet) Then
                             tmpJet = New TJet
+                            tmpJet.jet = v
                             resetEnemyFlare(tmpJet) 'add flares
 
 

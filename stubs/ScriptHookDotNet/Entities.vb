@@ -129,8 +129,8 @@ Namespace GTA
         Public ReadOnly Metadata As New Metadata
         Public Blip As Blip
         Friend Deleted As Boolean
-        Friend AttachedTo As Entity
-        Friend AttachOffset As Vector3
+        Public AttachedTo As Entity
+        Public AttachOffset As Vector3
         Private pos As Vector3
         Private rot As Vector3
 
@@ -328,6 +328,7 @@ Namespace GTA
         End Property
 
         Public Sub AttachToVehicle(vehicle As Vehicle, offset As Vector3, rotation As Vector3)
+            If vehicle Is Nothing Then Throw New ArgumentNullException(NameOf(vehicle))
             AttachTo(vehicle, offset)
         End Sub
     End Class
