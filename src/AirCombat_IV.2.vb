@@ -163,7 +163,7 @@ Partial Public Class AirCombat_IV
         If Player.Character.isAlive = True Then
 
             '/* Try to eject without Area51 */
-            If isInJet() = True And myJet.Speed > 5 = True Then
+            If isInJet() = True AndAlso myJet.Speed > 5 = True Then
 
                 bIsFlyingByPlayer = True
 
