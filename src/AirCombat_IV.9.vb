@@ -254,10 +254,9 @@ Partial Public Class AirCombat_IV
 
     ''' <summary>
     ''' Reads every jet file in .\Scripts\JetFiles\Jets\ into TCustomJetCFGList, one entry a file,
-    ''' in the order of their names.
-    ''' The rocket_N, cannon_N and engine_N sections are the ones saveNewSetup writes; N counts up
-    ''' from 1 while the section has an enabled key. A missing key keeps the class default, and -1
-    ''' for a part id.
+    ''' in the order of their names. The rocket_N, cannon_N and engine_N sections are the ones
+    ''' saveNewSetup writes; N counts up from 1 while the section has an enabled key. A missing key
+    ''' keeps the class default, and -1 for a part id.
     ''' </summary>
     Private Sub loadJetConfig()
         Dim n As Short

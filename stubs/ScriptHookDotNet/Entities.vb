@@ -475,7 +475,6 @@ Namespace GTA
                 Return items(w)
             End Get
         End Property
-        Public Selected As WeaponInfo
     End Class
 
     Public Class WeaponInfo

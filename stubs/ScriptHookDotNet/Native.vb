@@ -56,9 +56,7 @@ Namespace GTA.Native
                     CType(a(0), Vehicle).Speed = CSng(a(1))
                 Case "WARP_CHAR_FROM_CAR_TO_COORD"
                     CType(a(0), Ped).Position = New Vector3(CSng(a(1)), CSng(a(2)), CSng(a(3)))
-                Case "ATTACH_OBJECT_TO_CAR"
-                    CType(a(0), Entity).AttachTo(CType(a(1), Entity), New Vector3(CSng(a(3)), CSng(a(4)), CSng(a(5))))
-                Case "ATTACH_CAR_TO_CAR"
+                Case "ATTACH_OBJECT_TO_CAR", "ATTACH_CAR_TO_CAR"
                     CType(a(0), Entity).AttachTo(CType(a(1), Entity), New Vector3(CSng(a(3)), CSng(a(4)), CSng(a(5))))
                 Case "SET_OBJECT_INITIAL_VELOCITY"
                     CType(a(0), Entity).Velocity = New Vector3(CSng(a(1)), CSng(a(2)), CSng(a(3)))
