@@ -59,7 +59,9 @@ Module Program
                         Case "ped"
                             Console.WriteLine("ped " & World.CreatePed(w(1), Vec(w, 2)).Handle)
                         Case "health"
-                            World.Player.Character.CurrentVehicle.Health = Single.Parse(w(1), Inv)
+                            Dim v As Vehicle = World.Player.Character.CurrentVehicle
+                            If w.Length > 2 Then v = World.Vehicles.First(Function(x) x.Handle = Integer.Parse(w(2)))
+                            v.Health = Single.Parse(w(1), Inv)
                         Case "state"
                             PrintState()
                         Case "natives"

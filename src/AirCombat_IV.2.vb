@@ -457,6 +457,7 @@ Partial Public Class AirCombat_IV
             End If
 
         Catch
+            msg("error creating jet", 2000)
 
         End Try
 

@@ -186,6 +186,7 @@ Partial Public Class AirCombat_IV
             End If
         End If
 
+        If Exists(Me.tmpJet.jet) Then Me.tmpJet.jet.Delete()
         Return False
 
     End Function

@@ -432,10 +432,11 @@ Partial Public Class AirCombat_IV
                             If Exists(Game.DefaultCamera.Direction) Then camGun.Direction = Game.DefaultCamera.Direction
                         End If
                         If Not camPilotHidePlayer Then
-                            ' The second range catches heading differences that wrap past 360.
-                            ' Example: camera 10 and jet 350 give -340, which counts as front.
+                            ' The outer ranges catch heading differences that wrap past 360.
+                            ' Example: camera 10 and jet 350 give -340, and camera 350 and jet 10
+                            ' give 340, which count as front.
                             Dim direcX As Double = Game.CurrentCamera.Heading - myJet.Heading
-                            If (direcX < -300 AndAlso direcX > -425) OrElse (direcX < 61 AndAlso direcX > -61) Then 'front
+                            If (direcX < -300 AndAlso direcX > -425) OrElse (direcX > 300 AndAlso direcX < 425) OrElse (direcX < 61 AndAlso direcX > -61) Then 'front
                                 Native.Function.Call("SET_DRAW_PLAYER_COMPONENT", New Native.Parameter() {7, False})
                                 Native.Function.Call("SET_DRAW_PLAYER_COMPONENT", New Native.Parameter() {0, False})
                                 Native.Function.Call("SET_DRAW_PLAYER_COMPONENT", New Native.Parameter() {9, False})
@@ -1177,10 +1178,10 @@ Partial Public Class AirCombat_IV
                                                 End If
                                             End If
                                             If enemyJet_shoot_cannon AndAlso Math.Abs(aj.jet.Position.Z - myJet.Position.Z) <= 10 Then 'If si between 10 meters from mi heigh
-                                                If (aj.jet.Direction - Player.Character.Direction).DistanceTo(Vector3.Zero) <= 0.5 Then
-                                                    aj.shoot20mm((Player.Character.Position + planeDir() * 10).Around(3), enemyJet_cannon_dmg)
-                                                ElseIf (aj.jet.Direction - Player.Character.Direction).DistanceTo(Vector3.Zero) <= 0.2 Then
+                                                If (aj.jet.Direction - Player.Character.Direction).DistanceTo(Vector3.Zero) <= 0.2 Then
                                                     aj.shoot20mm((Player.Character.Position + planeDir() * 5).Around(1), enemyJet_cannon_dmg)
+                                                ElseIf (aj.jet.Direction - Player.Character.Direction).DistanceTo(Vector3.Zero) <= 0.5 Then
+                                                    aj.shoot20mm((Player.Character.Position + planeDir() * 10).Around(3), enemyJet_cannon_dmg)
                                                 End If
                                             End If
                                         Else

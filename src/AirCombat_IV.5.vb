@@ -259,6 +259,7 @@ Partial Public Class AirCombat_IV
                         Next
 
                         v = World.CreateVehicle(ap.jetModel, ap.jetPos)
+                        If ap.autoCreateJet Then ap.createdJet = v
 
 
                         ' Skin 0 keeps the model's default livery.
@@ -731,11 +732,9 @@ Partial Public Class AirCombat_IV
 
             Native.Function.Call("stop_ptfx", j.PTFXSmoke)
             Native.Function.Call("stop_ptfx", j.PTFXFire)
-            Native.Function.Call("stop_ptfx", j.PTFXExp)
 
             j.PTFXSmoke = 0
             j.PTFXFire = 0
-            j.PTFXExp = 0
 
             If Exists(j.p) Then
 

@@ -18,7 +18,7 @@ Partial Public Class AirCombat_IV
                 ' Only one rocket launches per call: the Return ends the loop, and each launch
                 ' restarts the launcher's cooldown.
                 If j.timeWaitLaunch <= 0 And Not rr.launched And j.lockedOnTarget Then
-                    rr.launch(planeDir, True)
+                    rr.launch(enemyDir(j), True)
                     ' Lifetime in milliseconds, counted down by Interval while the rocket flies.
                     rr.timeOut = 3000
                     j.timeWaitLaunch = enemyJet_rocket_timewait
@@ -255,8 +255,9 @@ Partial Public Class AirCombat_IV
         Native.Function.Call("stop_sound", IDsndRocketMove)
         ' searchHeliAux does nothing unless the player started below st_height_teleport.
         st_in_earth = (Player.Character.Position.Z < st_height_teleport)
-        ' Blocks until the player is seated, so isInJet holds once this returns.
-        While Not Player.Character.isSittingInVehicle(myJet)
+        ' Blocks until the player is seated, dies or leaves the jet, so isInJet holds once this
+        ' returns unless he died or left.
+        While Player.Character.isAlive AndAlso Exists(Player.Character.CurrentVehicle) AndAlso Not Player.Character.isSittingInVehicle(myJet)
             Wait(100)
         End While
     End Sub

@@ -62,7 +62,7 @@ Partial Public Class AirCombat_IV
             j = 0
             If jetList(i).isMP = True Then
                 If Exists(jetList(i).jet) Then
-                    If jetList(i).jet.Health <= 0 Then
+                    If jetList(i).jet.Health <= 0 AndAlso jetList(i).timeRemove = -1000 Then
                         If Exists(TJetLocked) Then
                             ' Drop references to the destroyed jet so locking and attack logic
                             ' stop following it.

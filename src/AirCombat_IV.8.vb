@@ -326,6 +326,7 @@ Partial Public Class AirCombat_IV
             If e.ParameterCount > 0 Then
 
                 If e.Parameter(0) = "flaps" Then
+                    If bSetupHelpMode AndAlso Exists(myJet) Then myJet.FreezePosition = False
                     bSetupHelpMode = False
                     bSpawnMenuON = False
                     bShowPosition = False
@@ -338,6 +339,7 @@ Partial Public Class AirCombat_IV
 
                 ElseIf e.Parameter(0) = "pos" Then
                     bSpawnMenuON = False
+                    If bSetupHelpMode AndAlso Exists(myJet) Then myJet.FreezePosition = False
                     bSetupHelpMode = False
                     bFlapsHelpMode = False
                     bShowPosition = Not bShowPosition

@@ -441,13 +441,13 @@ Partial Public Class AirCombat_IV
     End Sub
 
     ''' <summary>
-    ''' A new generator is seeded from the current millisecond on each call, so two calls in the
-    ''' same millisecond return the same number. The max bound is exclusive, and min greater than
-    ''' max throws ArgumentOutOfRangeException. The result is returned boxed as Object.
+    ''' One generator, seeded once, serves every call, so calls in the same millisecond differ. The
+    ''' max bound is exclusive, and min greater than max throws ArgumentOutOfRangeException. The
+    ''' result is returned boxed as Object.
     ''' </summary>
     Private Function random(ByVal min As Integer, ByVal max As Integer) As Object
         Dim result As Object
-        Dim rnd As New System.Random(DateTime.Now.Millisecond)
+        Static rnd As New System.Random()
         result = rnd.Next(min, max)
         Return result
     End Function

@@ -2,13 +2,20 @@ Public Class PickupTests
     Inherits ScriptTest
 
     <Fact>
-    Public Sub The_parked_jet_of_an_autoCreateJet_point_waits_at_its_jetPos()
+    Public Sub The_parked_jet_of_an_autoCreateJet_point_waits_at_its_jetPos_and_the_jet_picked_up_there_stays()
         Ticks(100)
         Dim parked As Vehicle = Assert.Single(World.Vehicles.Where(Function(v) Script.Exists(v) AndAlso v.Model.Name = "f16"))
         Assert.Equal(New Vector3(100, 30, 0), parked.Position)
         Assert.Equal(90.0F, parked.Heading)
         Assert.Equal(1, parked.Livery)
         Assert.Equal(2, World.Blips.Where(Function(b) b.Position = New Vector3(100, 0, 0) OrElse b.Position = New Vector3(-100, 0, 0)).Count())
+        Me_.Position = New Vector3(101, 1, 0)
+        Ticks(5)
+        Dim picked As Vehicle = MyJet
+        Assert.Equal("f16", picked.Model.Name)
+        Ticks(100)
+        Assert.Same(picked, MyJet)
+        Assert.Single(World.Vehicles.Where(Function(v) Script.Exists(v) AndAlso v.Model.Name = "f16"))
     End Sub
 
     <Fact>
