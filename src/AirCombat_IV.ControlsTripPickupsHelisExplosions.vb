@@ -36,7 +36,7 @@ Partial Public Class AirCombat_IV
 
 #Region "Check Key pressed with controller"
 
-    Private Function tmpAccelerating() As Boolean
+    Private Function isAccelerating() As Boolean
 
 
         ' While lastXBoxInput is above zero the keyboard throttle is ignored, and only the
@@ -51,7 +51,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpBraking() As Boolean
+    Private Function isBraking() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isGameKeyPressed(GameKey.VehicleFlyThrottleDown) Then
@@ -64,7 +64,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpTurningRight() As Boolean
+    Private Function isTurningRight() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isKeyPressed(hkTurnRight) Then
@@ -78,7 +78,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpTurningLeft() As Boolean
+    Private Function isTurningLeft() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isKeyPressed(hkTurnLeft) Then
@@ -91,7 +91,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpRollingLeft() As Boolean
+    Private Function isRollingLeft() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isGameKeyPressed(GameKey.VehicleFlyRollLeftOnly) Then
@@ -109,7 +109,7 @@ Partial Public Class AirCombat_IV
         End If
     End Function
 
-    Private Function tmpRollingRight() As Boolean
+    Private Function isRollingRight() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isGameKeyPressed(GameKey.VehicleFlyRollRightOnly) Then
@@ -126,7 +126,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpGoingUp() As Boolean
+    Private Function isGoingUp() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isKeyPressed(hkJetMoveUp) Then
@@ -134,7 +134,7 @@ Partial Public Class AirCombat_IV
             If Not Game.isKeyPressed(hkUp) Then
 
                 ' A stick Y below zero counts as going up, and above zero as going down in
-                ' tmpGoingDown.
+                ' isGoingDown.
                 If Not controllerState.IsConnected OrElse Not (controllerState.ThumbSticks.Left.Y < 0) Then Return False
 
             End If
@@ -147,7 +147,7 @@ Partial Public Class AirCombat_IV
 
     End Function
 
-    Private Function tmpGoingDown() As Boolean
+    Private Function isGoingDown() As Boolean
 
 
         If lastXBoxInput > 0 OrElse Not Game.isKeyPressed(hkJetMoveDown) Then

@@ -758,7 +758,7 @@ Partial Public Class AirCombat_IV
                     ' held, reaching 1 after about 9 ticks. It drops back to 0.1 when every
                     ' control is released.
                     If myJet.Speed > 40 Then 'Action in the sky
-                        If Not Game.isKeyPressed(hkTurnLeft) AndAlso Not Game.isKeyPressed(hkTurnRight) AndAlso Not Game.isKeyPressed(hkRollLeft) AndAlso Not Game.isKeyPressed(hkRollRight) AndAlso Not Game.isKeyPressed(hkUp) AndAlso Not Game.isKeyPressed(hkDown) AndAlso Not tmpTurningLeft() AndAlso Not tmpTurningRight() Then
+                        If Not Game.isKeyPressed(hkTurnLeft) AndAlso Not Game.isKeyPressed(hkTurnRight) AndAlso Not Game.isKeyPressed(hkRollLeft) AndAlso Not Game.isKeyPressed(hkRollRight) AndAlso Not Game.isKeyPressed(hkUp) AndAlso Not Game.isKeyPressed(hkDown) AndAlso Not isTurningLeft() AndAlso Not isTurningRight() Then
                             moveForceMultAux = 0.1
                         Else
                             If moveForceMultAux < 1 Then
@@ -767,12 +767,12 @@ Partial Public Class AirCombat_IV
                                 moveForceMultAux = 1
                             End If
                         End If
-                        If Game.isKeyPressed(hkTurnLeft) OrElse tmpTurningLeft() Then
+                        If Game.isKeyPressed(hkTurnLeft) OrElse isTurningLeft() Then
                             ' The sideways force is applied ahead of the centre, at front/3, so it
                             ' yaws the nose rather than sliding the jet.
                             myJet.ApplyForceRelative(Vector3.RelativeFront / 3, Vector3.WorldEast * myActualJet.moveLeftForce * moveForceMultAux)
                         End If
-                        If Game.isKeyPressed(hkTurnRight) OrElse tmpTurningRight() Then
+                        If Game.isKeyPressed(hkTurnRight) OrElse isTurningRight() Then
                             myJet.ApplyForceRelative(Vector3.RelativeFront / 3, Vector3.WorldWest * myActualJet.moveRightForce * moveForceMultAux)
                         End If
                         If Game.isKeyPressed(hkRollLeft) Then
@@ -793,7 +793,7 @@ Partial Public Class AirCombat_IV
                         ' Taxi steering works only below speed 10 and within 8 of the ground, with
                         ' triple turning force. Above speed 5, an opposite push at the tail
                         ' tightens the turn.
-                        If Not tmpTurningLeft() AndAlso Not tmpTurningRight() AndAlso Not tmpRollingLeft() AndAlso Not tmpRollingRight() AndAlso Not tmpGoingUp() AndAlso Not tmpGoingDown() Then
+                        If Not isTurningLeft() AndAlso Not isTurningRight() AndAlso Not isRollingLeft() AndAlso Not isRollingRight() AndAlso Not isGoingUp() AndAlso Not isGoingDown() Then
                             moveForceMultAux = 0.1
                         Else
                             If moveForceMultAux < 1 Then
@@ -802,31 +802,31 @@ Partial Public Class AirCombat_IV
                                 moveForceMultAux = 1
                             End If
                         End If
-                        If tmpTurningLeft() Then
+                        If isTurningLeft() Then
                             myJet.ApplyForceRelative(Vector3.RelativeFront / 10, Vector3.WorldEast * myActualJet.moveLeftForce * moveForceMultAux * 3)
                         End If
-                        If tmpTurningRight() Then
+                        If isTurningRight() Then
                             myJet.ApplyForceRelative(Vector3.RelativeFront / 10, Vector3.WorldWest * myActualJet.moveRightForce * moveForceMultAux * 3)
                         End If
-                        If tmpGoingDown() Then
+                        If isGoingDown() Then
                             myJet.ApplyForceRelative(Vector3.RelativeFront / 10, Vector3.WorldUp * 2 * myActualJet.moveDownForce * moveForceMultAux)
                         End If
-                        If myJet.Speed > 5 AndAlso (tmpTurningLeft() OrElse tmpTurningRight()) Then 'Move the back
-                            If tmpTurningLeft() Then
+                        If myJet.Speed > 5 AndAlso (isTurningLeft() OrElse isTurningRight()) Then 'Move the back
+                            If isTurningLeft() Then
                                 myJet.ApplyForceRelative(Vector3.RelativeBack / 10, Vector3.WorldEast * myActualJet.moveLeftForce * moveForceMultAux * -3)
                             End If
-                            If tmpTurningRight() Then
+                            If isTurningRight() Then
                                 myJet.ApplyForceRelative(Vector3.RelativeBack / 10, Vector3.WorldWest * myActualJet.moveRightForce * moveForceMultAux * -3)
                             End If
                         End If
                         ' Turning clears bMustStop so the zero-speed pin does not hold a taxiing
                         ' jet in place.
-                        If tmpTurningLeft() OrElse tmpTurningRight() Then 'Faking breaking, but it is necessary
+                        If isTurningLeft() OrElse isTurningRight() Then 'Faking breaking, but it is necessary
                             bMustStop = False
                         End If
                     End If
                     ' Throttle only works below 700 above ground.
-                    If tmpAccelerating() AndAlso groundDist < 700 Then 'Actions of speed and braking
+                    If isAccelerating() AndAlso groundDist < 700 Then 'Actions of speed and braking
                         bMustStop = False
                         ' Below 80, and more than 10 above ground, speed gains 0.1 plus speed/200
                         ' each tick. Example: 50 gains 0.35. Space adds a further speed/50. Near
@@ -846,7 +846,7 @@ Partial Public Class AirCombat_IV
                             ' overshoot maxJetSpeed slightly.
                             If actualJetSpeed < myActualJet.maxJetSpeed Then actualJetSpeed += (myActualJet.maxJetSpeed + 100) / actualJetSpeed / 5
                         End If
-                    ElseIf tmpBraking Then
+                    ElseIf isBraking Then
                         If actualJetSpeed > 60 Then actualJetSpeed -= 0.8
                     Else
                         If actualJetSpeed > 80 Then
@@ -856,7 +856,7 @@ Partial Public Class AirCombat_IV
 
                     ' Pitching above 80, when above half of max speed, costs twice the
                     ' acceleration step. Example: max 200 at speed 150 loses 0.8.
-                    If actualJetSpeed > 80 AndAlso actualJetSpeed > myActualJet.maxJetSpeed / 2 AndAlso (tmpGoingDown() OrElse tmpGoingUp()) Then actualJetSpeed -= (myActualJet.maxJetSpeed + 100) / actualJetSpeed / 5 * 2
+                    If actualJetSpeed > 80 AndAlso actualJetSpeed > myActualJet.maxJetSpeed / 2 AndAlso (isGoingDown() OrElse isGoingUp()) Then actualJetSpeed -= (myActualJet.maxJetSpeed + 100) / actualJetSpeed / 5 * 2
 
                     ' Forward speed is forced only more than 6 above ground. Braking on the ground
                     ' pushes back by 1% of speed and zeroes the target. Below speed 2 it sets
@@ -864,7 +864,7 @@ Partial Public Class AirCombat_IV
                     ' or throttle clears it.
                     If groundDist > 6 Then
                         Native.Function.Call("SET_CAR_FORWARD_SPEED", myJet, actualJetSpeed)
-                    ElseIf tmpBraking AndAlso groundDist < 8 Then
+                    ElseIf isBraking AndAlso groundDist < 8 Then
                         myJet.ApplyForceRelative(Vector3.RelativeBack * (myJet.Speed * 0.01))
                         actualJetSpeed = 0
                         If myJet.Speed < 2 Then
@@ -923,7 +923,7 @@ Partial Public Class AirCombat_IV
                         ' Wings sweep back by 0.1 per tick, down to 1 degree, while accelerating
                         ' above speed 60. Otherwise they move 0.3 per tick toward maxWingAngle.
                         If (myActualJet.maxWingAngle > 0 AndAlso myActualJet.left_wing_id > -1 AndAlso myActualJet.right_wing_id > -1) Then
-                            If tmpAccelerating() AndAlso myJet.Speed > 60 Then
+                            If isAccelerating() AndAlso myJet.Speed > 60 Then
                                 If myActualJet.wingsAngle > 1 Then myActualJet.wingsAngle -= 0.1
                             Else
                                 If myActualJet.wingsAngle < myActualJet.maxWingAngle Then myActualJet.wingsAngle += 0.3
@@ -938,16 +938,16 @@ Partial Public Class AirCombat_IV
                         ' disable the block. When both flaps share one id, only the left call is
                         ' made.
                         If myActualJet.idleFlapsAngle > 0 AndAlso myActualJet.minFlapsAngle > -1 AndAlso myActualJet.maxFlapsAngle > 0 AndAlso myActualJet.left_flap_id > -1 AndAlso myActualJet.right_flap_id > -1 Then
-                            If tmpRollingLeft() Then
+                            If isRollingLeft() Then
                                 Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.left_flap_id, True, myActualJet.minFlapsAngle * 0.017444444444444446)
                                 If myActualJet.right_flap_id <> myActualJet.left_flap_id Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.right_flap_id, True, myActualJet.maxFlapsAngle * 0.017444444444444446)
-                            ElseIf tmpRollingRight() Then
+                            ElseIf isRollingRight() Then
                                 Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.left_flap_id, True, myActualJet.maxFlapsAngle * 0.017444444444444446)
                                 If myActualJet.right_flap_id <> myActualJet.left_flap_id Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.right_flap_id, True, myActualJet.minFlapsAngle * 0.017444444444444446)
-                            ElseIf tmpGoingDown() Then
+                            ElseIf isGoingDown() Then
                                 Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.left_flap_id, True, myActualJet.maxFlapsAngle * 0.017444444444444446)
                                 If myActualJet.right_flap_id <> myActualJet.left_flap_id Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.right_flap_id, True, myActualJet.maxFlapsAngle * 0.017444444444444446)
-                            ElseIf tmpGoingUp() Then
+                            ElseIf isGoingUp() Then
                                 Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.left_flap_id, True, myActualJet.minFlapsAngle * 0.017444444444444446)
                                 If myActualJet.right_flap_id <> myActualJet.left_flap_id Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.right_flap_id, True, myActualJet.minFlapsAngle * 0.017444444444444446)
                             Else
@@ -959,10 +959,10 @@ Partial Public Class AirCombat_IV
                         ' Each rudder id of -1 is skipped on its own. The whole block needs all
                         ' three angles set.
                         If myActualJet.rudder_idle_angle > 0 AndAlso myActualJet.rudder_min_angle > -1 AndAlso myActualJet.rudder_max_angle > 0 Then
-                            If tmpRollingLeft() OrElse tmpTurningLeft() Then
+                            If isRollingLeft() OrElse isTurningLeft() Then
                                 If myActualJet.rudder_1_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.rudder_1_id, True, myActualJet.rudder_min_angle * 0.017444444444444446)
                                 If myActualJet.rudder_2_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.rudder_2_id, True, myActualJet.rudder_min_angle * 0.017444444444444446)
-                            ElseIf tmpRollingRight() OrElse tmpTurningRight() Then
+                            ElseIf isRollingRight() OrElse isTurningRight() Then
                                 If myActualJet.rudder_1_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.rudder_1_id, True, myActualJet.rudder_max_angle * 0.017444444444444446)
                                 If myActualJet.rudder_2_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.rudder_2_id, True, myActualJet.rudder_max_angle * 0.017444444444444446)
                             Else
@@ -972,10 +972,10 @@ Partial Public Class AirCombat_IV
                         End If
 
                         If myActualJet.elevator_idle_angle > 0 AndAlso myActualJet.elevator_min_angle > -1 AndAlso myActualJet.elevator_max_angle > 0 Then
-                            If tmpRollingLeft() OrElse tmpTurningLeft() Then
+                            If isRollingLeft() OrElse isTurningLeft() Then
                                 If myActualJet.elevator_1_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.elevator_1_id, True, myActualJet.elevator_min_angle * 0.017444444444444446)
                                 If myActualJet.elevator_2_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.elevator_2_id, True, myActualJet.elevator_min_angle * 0.017444444444444446)
-                            ElseIf tmpRollingRight() OrElse tmpTurningRight() Then
+                            ElseIf isRollingRight() OrElse isTurningRight() Then
                                 If myActualJet.elevator_1_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.elevator_1_id, True, myActualJet.elevator_max_angle * 0.017444444444444446)
                                 If myActualJet.elevator_2_id <> -1 Then Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.elevator_2_id, True, myActualJet.elevator_max_angle * 0.017444444444444446)
                             Else
@@ -990,7 +990,7 @@ Partial Public Class AirCombat_IV
                             ' branch is still running, the previous angle is re-applied. When it
                             ' ends, the new angle is applied and the opposite countdown is reset
                             ' to 1000 ms.
-                            If jetAux.isOnAllWheels OrElse jetAux.Position.DistanceTo(World.GetGroundPosition(jetAux.Position, GroundType.NextAboveCurrent)) < 50 OrElse tmpBraking Then
+                            If jetAux.isOnAllWheels OrElse jetAux.Position.DistanceTo(World.GetGroundPosition(jetAux.Position, GroundType.NextAboveCurrent)) < 50 OrElse isBraking Then
                                 If timeWaitCloseGears <= 0 Then
                                     Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.front_gears_r_id, True, myActualJet.gears_closed_angle * 0.017444444444444446)
                                     Native.Function.Call("CONTROL_CAR_DOOR", jetAux, myActualJet.front_gears_l_id, True, myActualJet.gears_closed_angle * 0.017444444444444446)
@@ -1321,7 +1321,7 @@ Partial Public Class AirCombat_IV
                         End If
                     End If
                 End If
-                If tmpAccelerating() Then 'Used to increment the sound of the jet when is 
+                If isAccelerating() Then 'Used to increment the sound of the jet when is 
                     If Game.isKeyPressed(Keys.Space) Then
                         multiAux = myActualJet.engineMaxFxSize * 1.5
                         soundOffsetAux = 13
@@ -1329,7 +1329,7 @@ Partial Public Class AirCombat_IV
                         multiAux = myActualJet.engineMaxFxSize
                         soundOffsetAux = 1
                     End If
-                ElseIf tmpBraking() Then
+                ElseIf isBraking() Then
                     multiAux = myActualJet.engineMinFxSize
                     Native.Function.Call("stop_sound", IDSndJetAccel)
                     timeWaitIDSndJetAccel = 0
