@@ -93,48 +93,48 @@ Partial Public Class AirCombat_IV
 
             'If the player is inside a jet
             If isInJet() Then
-                Dim i As Short, xxNow, x, xx, yy As Short
+                Dim i As Short, tickY, ladderCentre, ladderBottom, ladderTop As Short
                 Dim margTop, actualHeight_p As Double
-                Dim actual_lifethpr As Double
+                Dim healthFraction As Double
                 'Jet RPM
                 margTop = myHeight / 2
                 ' Altitude ladder scale is myHeight / 500 px per unit of height, centred on half
                 ' the screen height. With myHeight = 1080 and Z = 100, x = 540 + 2.16 * 100 = 756.
                 actualHeight_p = myHeight / 500
-                x = Math.Round(margTop + actualHeight_p * Player.Character.Position.Z)
-                xx = 320
-                yy = CShort(170)
+                ladderCentre = Math.Round(margTop + actualHeight_p * Player.Character.Position.Z)
+                ladderBottom = 320
+                ladderTop = 170
 
                 If jetList.Count > 0 Then
                     ' The bottom panel slides 65 px left for each enemy jet, the same step as the
                     ' enemy icons. It stops at 21 jets (65 * 21 = 1365), matching the 21 icons
                     ' drawn below.
                     If jetList.Count < 22 Then
-                        drawSpriteAux(e, texBotton, myWidth + Math.Round(myWidth / 4) - (65 * jetList.Count) + 115, CShort(950), 1920, 220, 0, Drawing.Color.White, False)
+                        drawSpriteAux(e, texBotton, myWidth + Math.Round(myWidth / 4) - (65 * jetList.Count) + 115, 950, 1920, 220, 0, Drawing.Color.White, False)
                     Else
-                        drawSpriteAux(e, texBotton, myWidth + Math.Round(myWidth / 4) - 1365 + 115, CShort(950), 1920, 220, 0, Drawing.Color.White, False)
+                        drawSpriteAux(e, texBotton, myWidth + Math.Round(myWidth / 4) - 1365 + 115, 950, 1920, 220, 0, Drawing.Color.White, False)
                     End If
                 End If
 
-                drawSpriteAux(e, texBackg, myWidth - 157, CShort(188), 331, 403, 0, System.Drawing.Color.White, False)
+                drawSpriteAux(e, texBackg, myWidth - 157, 188, 331, 403, 0, System.Drawing.Color.White, False)
                 drawTextAux(e, groundDist.ToString, myWidth - 55, 330, Drawing.Color.FromArgb(175, 0, 255, 150))
 
                 ' 401 ticks, 30 px apart, are laid around x. Only those strictly between y = 170
                 ' and y = 320 are drawn, so the ladder scrolls inside that window as altitude
                 ' changes.
                 For i = -200 To 200
-                    xxNow = CShort(x + (i * 30))
-                    If xxNow < xx AndAlso xxNow > yy Then
-                        drawSpriteAux(e, texLineAux, myWidth - 38, xxNow, 33, 8, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                    tickY = CShort(ladderCentre + (i * 30))
+                    If tickY < ladderBottom AndAlso tickY > ladderTop Then
+                        drawSpriteAux(e, texLineAux, myWidth - 38, tickY, 33, 8, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                     End If
                 Next
 
                 'trhp
-                actual_lifethpr = myJet.Health / 1000
+                healthFraction = myJet.Health / 1000
                 ' Health is read as a fraction of 1000 and floored at 0. The bar below is drawn
                 ' only at or under 1.0. It is 75 px long at full health, and its green channel
                 ' falls from 255 to 0, so the colour goes from yellow to red.
-                If actual_lifethpr < 0 Then actual_lifethpr = 0
+                If healthFraction < 0 Then healthFraction = 0
 
                 ' The wrap happens before the step is added, so rpmAnim can end a frame just above
                 ' 360.
@@ -144,16 +144,16 @@ Partial Public Class AirCombat_IV
                 ' The dial's step per frame follows relative speed: at half of maxJetSpeed it
                 ' turns 25 per frame.
                 rpmAnim += 50 * (myJet.Speed / myActualJet.maxJetSpeed)
-                drawSpriteAux(e, texJet, myWidth - 40, CShort(115), 57, 73, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                drawSpriteAux(e, texJet, myWidth - 40, 115, 57, 73, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                 ' The factor is close to pi / 180 and turns the degree count into radians.
-                drawSpriteAux(e, texRpm, myWidth - 39, CShort(416), 75, 75, rpmAnim * 0.017444444444444446, Drawing.Color.FromArgb(255, 255, 255, 255), True)
+                drawSpriteAux(e, texRpm, myWidth - 39, 416, 75, 75, rpmAnim * 0.017444444444444446, Drawing.Color.FromArgb(255, 255, 255, 255), True)
 
                 If Exists(jetEnemyAttacking) OrElse bWarnEnemyMissileLock Then
-                    drawSpriteAux(e, texMissileAlarm, Math.Round(myWidth / 2), CShort(45), 300, 60, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                    drawSpriteAux(e, texMissileAlarm, Math.Round(myWidth / 2), 45, 300, 60, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                 End If
 
                 If Exists(TJetLocked) OrElse Exists(heliLocked) OrElse bWarnMyMissileLock Then
-                    drawSpriteAux(e, texMissileLocked, Math.Round(myWidth / 2), CShort(85), 300, 60, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                    drawSpriteAux(e, texMissileLocked, Math.Round(myWidth / 2), 85, 300, 60, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                     If Exists(TJetLocked) Then
                         drawTargetedHUD(TJetLocked.jet)
                     End If
@@ -166,29 +166,29 @@ Partial Public Class AirCombat_IV
                 bWarnEnemyMissileLock = False
                 bWarnMyMissileLock = False
 
-                If actual_lifethpr <= 1 Then
+                If healthFraction <= 1 Then
 
-                    drawLineAux(e, myWidth - 20, 155, myWidth - 20, 155 - Math.Round(75 * actual_lifethpr), 5, Drawing.Color.FromArgb(200, 255, CInt(255 * actual_lifethpr), 0))
+                    drawLineAux(e, myWidth - 20, 155, myWidth - 20, 155 - Math.Round(75 * healthFraction), 5, Drawing.Color.FromArgb(200, 255, CInt(255 * healthFraction), 0))
 
                 End If
 
                 'Missile or cannon
-                For Each MR As MR In myActualJet.MRL
+                For Each r As MR In myActualJet.MRL
                     ' Disabled slots are skipped, but positions still come from the list index, so
                     ' they leave gaps. Missiles step 20 px and bombs 30 px.
-                    If MR.enabled = False Then Continue For
-                    If MR.launched = False Then
-                        If MR.isBomb = False Then
-                            drawSpriteAux(e, texMissile, myWidth - (20 * myActualJet.MRL.IndexOf(MR)) - 15, 35, 15, 58, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                    If r.enabled = False Then Continue For
+                    If r.launched = False Then
+                        If r.isBomb = False Then
+                            drawSpriteAux(e, texMissile, myWidth - (20 * myActualJet.MRL.IndexOf(r)) - 15, 35, 15, 58, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                         Else
-                            drawSpriteAux(e, texBomb, myWidth - (30 * myActualJet.MRL.IndexOf(MR)) - 15, 35, 30, 58, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
+                            drawSpriteAux(e, texBomb, myWidth - (30 * myActualJet.MRL.IndexOf(r)) - 15, 35, 30, 58, 0, Drawing.Color.FromArgb(255, 255, 255, 255), False)
                         End If
                     Else
                         ' Launched weapons stay on the HUD, drawn in grey.
-                        If MR.isBomb = False Then
-                            drawSpriteAux(e, texMissile, myWidth - (20 * myActualJet.MRL.IndexOf(MR)) - 15, 35, 15, 58, 0, Drawing.Color.FromArgb(255, 100, 100, 100), False)
+                        If r.isBomb = False Then
+                            drawSpriteAux(e, texMissile, myWidth - (20 * myActualJet.MRL.IndexOf(r)) - 15, 35, 15, 58, 0, Drawing.Color.FromArgb(255, 100, 100, 100), False)
                         Else
-                            drawSpriteAux(e, texBomb, myWidth - (30 * myActualJet.MRL.IndexOf(MR)) - 15, 35, 30, 58, 0, Drawing.Color.FromArgb(255, 100, 100, 100), False)
+                            drawSpriteAux(e, texBomb, myWidth - (30 * myActualJet.MRL.IndexOf(r)) - 15, 35, 30, 58, 0, Drawing.Color.FromArgb(255, 100, 100, 100), False)
                         End If
                     End If
 
@@ -204,10 +204,9 @@ Partial Public Class AirCombat_IV
                 End If
 
                 'Enemy Jets
-                Dim jjj As Short = jetList.Count - 1
                 ' i places each icon 65 px further left from the right edge. Only indices below 21
                 ' get an icon, and a "+" marks any extra jets.
-                For i = jjj To 0 Step -1
+                For i = jetList.Count - 1 To 0 Step -1
 
                     If Exists(jetList.Item(i).jet) = False OrElse Exists(jetList.Item(i).p) = False Then Continue For
 
@@ -215,8 +214,8 @@ Partial Public Class AirCombat_IV
                     ' Only entries whose timeRemove equals -1000 are drawn. removeJet sets the
                     ' same value.
                     If i < 21 AndAlso jetList.Item(i).timeRemove = -1000 AndAlso Exists(jetList.Item(i).p) Then
-                        actual_lifethpr = jetList.Item(i).jet.Health / 1000
-                        If actual_lifethpr < 0 Then actual_lifethpr = 0
+                        healthFraction = jetList.Item(i).jet.Health / 1000
+                        If healthFraction < 0 Then healthFraction = 0
 
                         If jetList.Item(i).is_hunter Then
                             drawSpriteAux(e, texJet, myWidth - (65 * i) - 35, myHeight - 85, 57, 73, 0, Drawing.Color.FromArgb(100, 255, 0, 0), False)
@@ -224,8 +223,8 @@ Partial Public Class AirCombat_IV
                             drawSpriteAux(e, texJet, myWidth - (65 * i) - 35, myHeight - 85, 57, 73, 0, Drawing.Color.FromArgb(100, 200, 200, 0), False)
                         End If
 
-                        If actual_lifethpr <= 1 Then
-                            drawLineAux(e, myWidth - (65 * i) - 10, myHeight - 45, myWidth - (65 * i) - 10, myHeight - Math.Round(45 + (75 * actual_lifethpr)), 5, Drawing.Color.FromArgb(200, 255, CInt(255 * actual_lifethpr), 0))
+                        If healthFraction <= 1 Then
+                            drawLineAux(e, myWidth - (65 * i) - 10, myHeight - 45, myWidth - (65 * i) - 10, myHeight - Math.Round(45 + (75 * healthFraction)), 5, Drawing.Color.FromArgb(200, 255, CInt(255 * healthFraction), 0))
                         End If
                         ' Labels the enemy that currently holds a lock on the player.
                         If jetList.Item(i).jet = jetEnemyAttacking Then
@@ -358,17 +357,17 @@ Partial Public Class AirCombat_IV
                         ' ground while attachment offsets are edited.
                         myJet.FreezePosition = True
                         myJet.Position = myJet.Position.ToGround + (Vector3.WorldUp * 300)
-                        Dim MR As MR
+                        Dim r As MR
                         ' Every rocket is hidden and its effect stopped. Only the selected slot is
                         ' reattached and shown with a trail, so it is the only one visible while
                         ' editing.
-                        For Each MR In myActualJet.MRL
-                            MR.rocket.Visible = False
-                            Native.Function.Call("stop_ptfx", MR.ptfxID)
-                            If myActualJet.MRL.IndexOf(MR) = SM_actual_rocket Then
-                                MR.attach(myJet)
-                                MR.ptfxID = Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", "weap_rocket_player", MR.rocket, 0, 0, 0, 0, 0, 0, 1.0)
-                                MR.rocket.Visible = True
+                        For Each r In myActualJet.MRL
+                            r.rocket.Visible = False
+                            Native.Function.Call("stop_ptfx", r.ptfxID)
+                            If myActualJet.MRL.IndexOf(r) = SM_actual_rocket Then
+                                r.attach(myJet)
+                                r.ptfxID = Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", "weap_rocket_player", r.rocket, 0, 0, 0, 0, 0, 0, 1.0)
+                                r.rocket.Visible = True
                             End If
                         Next
                     Else

@@ -364,10 +364,10 @@ Partial Public Class AirCombat_IV
             Exit Sub
         End If
 
-        Dim a As Short
-        Dim b As Double
-        Dim c As MR
-        Dim d As MR
+        Dim attempt As Short
+        Dim speedBeforeFreeze As Double
+        Dim rocketSlot As MR
+        Dim bombSlot As MR
 
         ' Cycles the livery through 0 to skin_count - 1 and shows it 1-based. With 3 liveries,
         ' presses go 2, 0, 1, 2, because actualSkin starts at 1.
@@ -390,7 +390,7 @@ Partial Public Class AirCombat_IV
         ' Spawning is tried up to three times, 50 ms apart, stopping at the first success. A
         ' failed press can block the script for about 150 ms.
         If isInJet() AndAlso (e.Key = hkSpawnEnemy OrElse e.Key = hkSpawnFugitive) Then
-            For a = 1 To 3
+            For attempt = 1 To 3
                 If spawnEnemyJet(e.Key, False) Then
                     Exit For
                 End If
@@ -411,7 +411,7 @@ Partial Public Class AirCombat_IV
                 ' after unfreezing, so the jet keeps flying.
                 If camMode = 4 Then
                     Player.Character.Visible = Not camPilotHidePlayer
-                    b = myJet.Speed
+                    speedBeforeFreeze = myJet.Speed
                     myJet.FreezePosition = True
                     Wait(10)
                     ' The eye point is 0.7 above the pilot and 0.06 ahead, converted into the
@@ -423,7 +423,7 @@ Partial Public Class AirCombat_IV
                     ' Unfreeze before restoring speed; the speed is set after the freeze is
                     ' lifted.
                     myJet.FreezePosition = False
-                    Native.Function.Call("SET_CAR_FORWARD_SPEED", myJet, b)
+                    Native.Function.Call("SET_CAR_FORWARD_SPEED", myJet, speedBeforeFreeze)
                     bFixedCockpitCam = True
                 Else
                     ' Every mode other than 4 shows the pilot again, in case mode 4 had hidden
@@ -458,11 +458,11 @@ Partial Public Class AirCombat_IV
         ' The left mouse button fires rockets only while weapon 0 is selected. Slots are taken in
         ' MRL order, and a slot whose launch fails passes to the next one.
         If (e.Key = hkShootRocket OrElse (currWeapon = 0 AndAlso e.Key = Keys.LButton)) AndAlso isInJet() AndAlso isJetOk() Then
-            For Each c In myActualJet.MRL
-                If c.enabled AndAlso Not c.isBomb AndAlso Not c.launched Then
+            For Each rocketSlot In myActualJet.MRL
+                If rocketSlot.enabled AndAlso Not rocketSlot.isBomb AndAlso Not rocketSlot.launched Then
                     ' Lock-on is requested only while a jet target exists. The locked jet and
                     ' helicopter are stored on the rocket after launch.
-                    If c.launch(planeDir() * 2.5, Exists(TJetLocked)) Then
+                    If rocketSlot.launch(planeDir() * 2.5, Exists(TJetLocked)) Then
                         timeWaitSoundRocket = 150
                         If camMode <> 4 Then
                             ' Mode 4 uses the second set of cockpit sounds.
@@ -473,13 +473,13 @@ Partial Public Class AirCombat_IV
                         Native.Function.Call("stop_sound", IDsndRocketMove)
                         ' The flight sound is attached to the rocket object, so it moves with the
                         ' rocket.
-                        Native.Function.Call("PLAY_SOUND_FROM_object", IDsndRocketMove, myActualJet.soundRocketMove, c.rocket)
+                        Native.Function.Call("PLAY_SOUND_FROM_object", IDsndRocketMove, myActualJet.soundRocketMove, rocketSlot.rocket)
                         timeWaitSoundRocket = 150
-                        c.timeOut = 3000
-                        c.TRocketsJetLocked = TJetLocked
-                        c.THeliLocked = heliLocked
+                        rocketSlot.timeOut = 3000
+                        rocketSlot.TRocketsJetLocked = TJetLocked
+                        rocketSlot.THeliLocked = heliLocked
                         ' Clears any explosion effect the slot still holds from its last use.
-                        Native.Function.Call("stop_ptfx", c.ptfxExpID)
+                        Native.Function.Call("stop_ptfx", rocketSlot.ptfxExpID)
                         ' One rocket per key press. Leaving here also skips the bomb and eject
                         ' checks for this press.
                         Exit Sub
@@ -491,13 +491,13 @@ Partial Public Class AirCombat_IV
         ' Bombs need more than 8 of ground clearance. The left mouse button drops them only while
         ' weapon 2 is selected.
         If (groundDist > 8 AndAlso (e.Key = hkDropBomb OrElse (currWeapon = 2 AndAlso e.Key = Keys.LButton))) AndAlso isInJet() AndAlso isJetOk() Then
-            For Each d In myActualJet.MRL
-                If d.enabled AndAlso d.isBomb AndAlso Not d.launched Then
+            For Each bombSlot In myActualJet.MRL
+                If bombSlot.enabled AndAlso bombSlot.isBomb AndAlso Not bombSlot.launched Then
                     ' The forward part is the plane direction scaled by speed over 1.5, and then
                     ' 50 is added straight down. With a unit direction and a speed factor of 60,
                     ' that is 40 forward and 50 down.
-                    d.launch(CType(planeDir() / 1.5 * myJetSpeedAux(), Vector3) + Vector3.WorldDown * 50, False)
-                    d.timeOut = 3000
+                    bombSlot.launch(CType(planeDir() / 1.5 * myJetSpeedAux(), Vector3) + Vector3.WorldDown * 50, False)
+                    bombSlot.timeOut = 3000
                     Native.Function.Call("stop_sound", IDSndBombRelease)
                     Native.Function.Call("PLAY_SOUND_FROM_vehicle", IDSndBombRelease, myActualJet.soundBombRelease, myJet)
                     ' The launch result is not checked. The first ready bomb slot ends the handler
