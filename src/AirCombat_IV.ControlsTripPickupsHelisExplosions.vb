@@ -6,34 +6,6 @@ Imports System.Drawing
 Partial Public Class AirCombat_IV
     Inherits Script
 
-    'water
-
-    'gear jet sequence timer
-
-    'my jet warning missile lock
-
-    'Space trip
-
-    'controller
-
-    'Aim ease
-
-    'hotkeys
-
-    'sounds
-
-    'camera
-
-    'Jets
-
-    'heli
-
-    'Jet AP
-
-'***************************************************************************************************
-'functions
-
-
 #Region "Check Key pressed with controller"
 
     Private Function isAccelerating() As Boolean

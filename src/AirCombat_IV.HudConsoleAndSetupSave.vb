@@ -10,11 +10,6 @@ Imports System.Drawing
 Partial Public Class AirCombat_IV
     Inherits Script
 
-    'width & height
-
-
-
-
     ''' <summary>
     ''' Draws every overlay once per frame. Setup mode draws alone and returns. The spawn menu does
     ''' not return, so the cockpit HUD is drawn over it when the player is in a jet. Any exception

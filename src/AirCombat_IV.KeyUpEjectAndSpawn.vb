@@ -8,15 +8,6 @@ Imports Microsoft.Xna.Framework.Input
 Partial Public Class AirCombat_IV
     Inherits Script
 
-#Region "Variables declaration"
-
-    '/* IDs to save player "standard" look (not the Chaff system ones) */
-
-    'Spawn menu keys definitions
-
-#End Region
-
-
 #Region "Keypress event"
 
     Private Sub keyUp(ByVal sender As Object, ByVal e As GTA.KeyEventArgs) Handles MyBase.KeyUp
