@@ -205,9 +205,9 @@ Partial Public Class AirCombat_IV
         If square Then
             ' In square mode the height is scaled by the width coefficient too, so the sprite
             ' keeps its aspect ratio on any resolution.
-            e.Graphics.DrawSprite(tex, CType((x * width_Coef), Single), CType((y * height_Coef), Single), CType((w * width_Coef), Single), CType((h * width_Coef), Single), CType(rot, Single), col)
+            e.Graphics.DrawSprite(tex, x * width_Coef, y * height_Coef, w * width_Coef, h * width_Coef, rot, col)
         Else
-            e.Graphics.DrawSprite(tex, CType((x * width_Coef), Single), CType((y * height_Coef), Single), CType((w * width_Coef), Single), CType((h * height_Coef), Single), CType(rot, Single), col)
+            e.Graphics.DrawSprite(tex, x * width_Coef, y * height_Coef, w * width_Coef, h * height_Coef, rot, col)
         End If
 
     End Sub
@@ -215,10 +215,10 @@ Partial Public Class AirCombat_IV
     Private Sub drawLineAux(ByVal e As GTA.GraphicsEventArgs, ByVal xIni As Double, ByVal yIni As Double, ByVal xFin As Double, ByVal yFin As Double, ByVal w As Double, ByVal col As System.Drawing.Color)
         ' Coordinates are in reference units scaled per axis. Line thickness follows the width
         ' coefficient only.
-        e.Graphics.DrawLine(CType((xIni * width_Coef), Single), CType((yIni * height_Coef), Single), CType((xFin * width_Coef), Single), CType((yFin * height_Coef), Single), CType((w * width_Coef), Single), col)
+        e.Graphics.DrawLine(xIni * width_Coef, yIni * height_Coef, xFin * width_Coef, yFin * height_Coef, w * width_Coef, col)
     End Sub
 
     Private Sub drawTextAux(ByVal e As GTA.GraphicsEventArgs, ByVal text As String, ByVal x As Double, ByVal y As Double, ByVal col As System.Drawing.Color)
-        e.Graphics.DrawText(text, CType((x * width_Coef), Single), CType((y * height_Coef), Single), col)
+        e.Graphics.DrawText(text, x * width_Coef, y * height_Coef, col)
     End Sub
 End Class

@@ -217,8 +217,7 @@ Partial Public Class AirCombat_IV
         If myFlares.Count = 0 Then
             ' Five flares are created once, and the list is reused for every later jet.
             For i As Int16 = 1 To 5
-                tmpFlare = New Flare
-                myFlares.Add(tmpFlare)
+                myFlares.Add(New Flare)
             Next
         End If
         For Each fl As Flare In myFlares

@@ -27,7 +27,7 @@ Partial Public Class AirCombat_IV
                     f.flareObj.Detach()
                     ' The push follows the jet's rotated direction at twice its speed, plus a
                     ' fixed downward force of 30.
-                    f.flareObj.ApplyForce(CType(Me.rotateVec(CType(Me.enemyDir(j), Vector3), i) * j.jet.Speed * 2, Vector3) + (Vector3.WorldDown * 30))
+                    f.flareObj.ApplyForce(CType(Me.rotateVec(Me.enemyDir(j), i) * j.jet.Speed * 2, Vector3) + (Vector3.WorldDown * 30))
                     f.PTFXFlare = Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", "weap_rocket_player", f.flareObj, 0, 0, 0, 0, 0, 0, 1.5)
                     i += 5
                 Next
@@ -43,8 +43,7 @@ Partial Public Class AirCombat_IV
         ' re-attaches the same flares to the given jet.
         If enemyFlares.Count = 0 Then
             For i As Int16 = 1 To 5
-                tmpFlare = New Flare
-                enemyFlares.Add(tmpFlare)
+                enemyFlares.Add(New Flare)
             Next
         End If
         ' Flares that no longer exist are recreated 50 units above the player before they are
@@ -75,12 +74,12 @@ Partial Public Class AirCombat_IV
         If (Me.TCustomJetCFGList.Count > 0) Then
             ' The range runs two past each end of the list, so after clamping the first and last
             ' configs take the overflow.
-            enemyCfg = CShort(Math.Round(Me.random(-2, (Me.TCustomJetCFGList.Count + 2))))
+            enemyCfg = CShort(Me.random(-2, (Me.TCustomJetCFGList.Count + 2)))
             ' Clamp to a valid index. With 4 configs, -1 becomes 0 and 5 becomes 3.
             If enemyCfg < 0 Then
                 enemyCfg = 0
             ElseIf enemyCfg > (Me.TCustomJetCFGList.Count - 1) Then
-                enemyCfg = CShort(Me.TCustomJetCFGList.Count - 1)
+                enemyCfg = Me.TCustomJetCFGList.Count - 1
             End If
 
             actualCFG = Me.TCustomJetCFGList(enemyCfg)

@@ -53,9 +53,9 @@ Partial Public Class AirCombat_IV
             Exit Sub
         Else
 
-            ' (timeOutMyFlare <= 0) is compared to True, so a flare needs the 3000 ms cooldown to
-            ' have reached zero. Plain And evaluates both sides.
-            If isInJet() = True And e.Key = hkFlare And timeOutMyFlare <= 0 = True AndAlso timeHKFlareDown < 100 Then
+            ' A tap, held under 100 ms, fans out every flare once the 3000 ms cooldown has reached
+            ' zero.
+            If isInJet() AndAlso e.Key = hkFlare AndAlso timeOutMyFlare <= 0 AndAlso timeHKFlareDown < 100 Then
                 Native.Function.Call("stop_sound", IDSndBombRelease)
                 Native.Function.Call("PLAY_SOUND_FROM_vehicle", IDSndBombRelease, myActualJet.soundBombRelease, myJet)
                 timeOutMyFlare = 3000

@@ -446,10 +446,8 @@ Partial Public Class AirCombat_IV
     ''' result is returned boxed as Object.
     ''' </summary>
     Private Function random(ByVal min As Integer, ByVal max As Integer) As Object
-        Dim result As Object
         Static rnd As New System.Random()
-        result = rnd.Next(min, max)
-        Return result
+        Return rnd.Next(min, max)
     End Function
 
     ''' <summary>

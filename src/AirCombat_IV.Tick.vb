@@ -503,8 +503,7 @@ Partial Public Class AirCombat_IV
                                             ' Trains are not pushed. A trains record is stored and
                                             ' the vehicle deleted, and the loop below creates an
                                             ' object for each entry with bCreate.
-                                            trainItem = New trains(auxVeh)
-                                            trainList.Add(trainItem)
+                                            trainList.Add(New trains(auxVeh))
                                             auxVeh.Delete()
                                         End If
                                     End If

@@ -28,7 +28,6 @@ Partial Public Class AirCombat_IV
     Private timeShoot20mm As Short = 0
     Private trainList As List(Of trains) = New List(Of trains)
     Private trainListAux As List(Of trains) = New List(Of trains)
-    Private trainItem As trains
     Private bResetPL As Boolean = False
     Private timeWaitSoundRocket As Double = 0
     Private original_model As Model = Nothing
@@ -218,7 +217,6 @@ Partial Public Class AirCombat_IV
     Private timeHKFlareDown As Double = 0
     Private timeWaitNextRelFlare As Double = 0
     Private timeShowFlareAux As Double = 0
-    Private tmpFlare As Flare
 
     Private myFlares As List(Of Flare) = New List(Of Flare)
     Private myFlaresResetList As List(Of Flare) = New List(Of Flare)
@@ -496,7 +494,7 @@ Partial Public Class AirCombat_IV
                     ' The forward part is the plane direction scaled by speed over 1.5, and then
                     ' 50 is added straight down. With a unit direction and a speed factor of 60,
                     ' that is 40 forward and 50 down.
-                    bombSlot.launch(CType(planeDir() / 1.5 * myJetSpeedAux(), Vector3) + Vector3.WorldDown * 50, False)
+                    bombSlot.launch(planeDir() / 1.5 * myJetSpeedAux() + Vector3.WorldDown * 50, False)
                     bombSlot.timeOut = 3000
                     Native.Function.Call("stop_sound", IDSndBombRelease)
                     Native.Function.Call("PLAY_SOUND_FROM_vehicle", IDSndBombRelease, myActualJet.soundBombRelease, myJet)
