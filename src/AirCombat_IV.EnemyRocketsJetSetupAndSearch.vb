@@ -155,9 +155,9 @@ Partial Public Class AirCombat_IV
         If Not Exists(Me.Player.Character.CurrentVehicle) OrElse isInJet() Then Return
         myActualJet = Nothing
         ' The first configuration whose model matches is used.
-        For Each wp As TCustomJetCFG In TCustomJetCFGList
-            If Player.Character.CurrentVehicle.Model = wp.jetModel Then
-                myActualJet = wp
+        For Each cfg As TCustomJetCFG In TCustomJetCFGList
+            If Player.Character.CurrentVehicle.Model = cfg.jetModel Then
+                myActualJet = cfg
                 Exit For
             End If
         Next
@@ -263,7 +263,7 @@ Partial Public Class AirCombat_IV
 
     Private Sub searchForOtherJets()
         Dim jet As TJet
-        Dim myP As Ped = Nothing
+        Dim driver As Ped = Nothing
 
         For Each j As TJet In jetList
             ' A jet whose vehicle is gone, or whose pilot is gone when it is not multiplayer, gets
@@ -284,8 +284,8 @@ Partial Public Class AirCombat_IV
                             Exit For
                         End If
                     Next
-                    myP = v.GetPedOnSeat(VehicleSeat.Driver)
-                    If Not Exists(jet) AndAlso Exists(myP) AndAlso Not myP.Metadata.IsJetPilot Then
+                    driver = v.GetPedOnSeat(VehicleSeat.Driver)
+                    If Not Exists(jet) AndAlso Exists(driver) AndAlso Not driver.Metadata.IsJetPilot Then
                         If Not Exists(jet) Then
                             tmpJet = New TJet
                             tmpJet.jet = v
@@ -297,7 +297,7 @@ Partial Public Class AirCombat_IV
 
                         End If
                         tmpJet.jet = v
-                        tmpJet.p = myP
+                        tmpJet.p = driver
                         tmpJet.is_hunter = False
                         tmpJet.is_fugitive = False
                         tmpJet.bAutoSpawn = False

@@ -63,15 +63,15 @@ Partial Public Class AirCombat_IV
                 ' The release angle starts at -5 and grows by 5 per flare (-5, 0, 5, ...), fanning
                 ' the flares out around the jet's heading.
                 Dim posDelta As Int16 = -5
-                For Each c As Flare In myFlares
+                For Each f As Flare In myFlares
 
-                    c.flareObj.Detach()
+                    f.flareObj.Detach()
                     ' The push scales with jet speed (speed 50 gives 100 times the rotated
                     ' direction), plus a fixed 30 downward.
-                    c.flareObj.ApplyForce(CType((rotateVec(planeDir(), posDelta) * myJet.Speed) * 2, Vector3) + Vector3.WorldDown * 30)
-                    c.PTFXFlare = Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", _
+                    f.flareObj.ApplyForce(CType((rotateVec(planeDir(), posDelta) * myJet.Speed) * 2, Vector3) + Vector3.WorldDown * 30)
+                    f.PTFXFlare = Native.Function.Call(Of Integer)("START_PTFX_ON_OBJ", _
                                                                             "weap_rocket_player", _
-                                                                            c.flareObj, _
+                                                                            f.flareObj, _
                                                                             0, _
                                                                             0, _
                                                                             0, _
@@ -301,7 +301,7 @@ Partial Public Class AirCombat_IV
                     Player.IgnoredByEveryone = False
                 Else
                     '/* Same loop but now looking for "normal" owned jets :D */
-                    Dim tmpJet As Vehicle = Nothing
+                    Dim jetToEnter As Vehicle = Nothing
 
 
                     ' The first configuration whose model matches wins. That is either the vehicle
@@ -311,22 +311,22 @@ Partial Public Class AirCombat_IV
                         '/* Check if player is in the plane :D */
                         If Exists(Player.Character.CurrentVehicle) Then
                             If Player.Character.CurrentVehicle.Model = _JET.jetModel Then
-                                tmpJet = Player.Character.CurrentVehicle
+                                jetToEnter = Player.Character.CurrentVehicle
                             End If
                         End If
 
-                        ' Once tmpJet is found it stays set, and Exit For stops the search.
-                        If Not Exists(tmpJet) Then
-                            tmpJet = World.GetClosestVehicle(Player.Character.Position + Player.Character.Direction, 7, _JET.jetModel)
+                        ' Once jetToEnter is found it stays set, and Exit For stops the search.
+                        If Not Exists(jetToEnter) Then
+                            jetToEnter = World.GetClosestVehicle(Player.Character.Position + Player.Character.Direction, 7, _JET.jetModel)
                         End If
 
-                        If Exists(tmpJet) = True Then
+                        If Exists(jetToEnter) = True Then
                             myActualJet = _JET
                             Exit For
                         End If
                     Next
 
-                    If Exists(tmpJet) Then
+                    If Exists(jetToEnter) Then
 
                         If Exists(camGun) Then
                             camGun.Deactivate()
@@ -337,7 +337,7 @@ Partial Public Class AirCombat_IV
                         ' The character is walked to a point one unit ahead of the jet while the
                         ' door opens.
                         Player.Character.Task.ClearAllImmediately()
-                        Player.Character.Task.GoTo(tmpJet.Position + tmpJet.Direction)
+                        Player.Character.Task.GoTo(jetToEnter.Position + jetToEnter.Direction)
 
 
                         If myActualJet.cockpit_id <> -1 Then
@@ -345,7 +345,7 @@ Partial Public Class AirCombat_IV
                                 Native.Function.Call("CONTROL_CAR_DOOR", myFakeJet, CInt(myActualJet.cockpit_id), True, 0.6977777777777778)
                             End If
 
-                            Native.Function.Call("CONTROL_CAR_DOOR", tmpJet, CInt(myActualJet.cockpit_id), True, 0.6977777777777778)
+                            Native.Function.Call("CONTROL_CAR_DOOR", jetToEnter, CInt(myActualJet.cockpit_id), True, 0.6977777777777778)
                             Wait(1000)
                         End If
 
@@ -365,7 +365,7 @@ Partial Public Class AirCombat_IV
                             variation_9 = Native.Function.Call(Of Integer)("GET_CHAR_DRAWABLE_VARIATION", Player.Character, 9)
 
                             Player.Model = myActualJet.pilot_model
-                            Player.Character.Task.WarpIntoVehicle(tmpJet, VehicleSeat.Driver)
+                            Player.Character.Task.WarpIntoVehicle(jetToEnter, VehicleSeat.Driver)
                         Catch
                             msg("Error trying to enter the jet...", 5000)
                         End Try
@@ -377,7 +377,7 @@ Partial Public Class AirCombat_IV
                                 Native.Function.Call("CONTROL_CAR_DOOR", myFakeJet, CInt(myActualJet.cockpit_id), True, 0)
                             End If
 
-                            Native.Function.Call("CONTROL_CAR_DOOR", tmpJet, CInt(myActualJet.cockpit_id), True, 0)
+                            Native.Function.Call("CONTROL_CAR_DOOR", jetToEnter, CInt(myActualJet.cockpit_id), True, 0)
                         End If
                     End If
                 End If
